@@ -311,7 +311,7 @@ divBreak1:
                   Exit For
                End If
             Next
-            For pipes = 0 To (vbr._NumPipes - 1)
+            For pipes As Integer = 0 To (vbr._NumPipes - 1)
                Dim strStart As String = MDMessages.GetMsg(2018) 'Structure
                Try
                   strStart = CType(vbr._Structures(pipes), IAeccStructure).Name

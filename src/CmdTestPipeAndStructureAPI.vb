@@ -246,21 +246,21 @@ Public Class CmdTestPipeAndStructureAPI
                 msg &= "??? [ERROR]"
             End Try
             msg &= vbCrLf & "  IsConnectedPipeFlowingIn = "
-            Try : msg &= CBool(stru.IsConnectedPipeFlowingIn(i)).ToString : Catch : End Try
+            Try : msg &= CBool(stru.IsConnectedPipeFlowingIn(i - 1)).ToString : Catch : End Try
             msg &= vbCrLf & "  IsConnectedPipeFlowingOut = "
-            Try : msg &= CBool(stru.IsConnectedPipeFlowingOut(i)).ToString : Catch : End Try
+            Try : msg &= CBool(stru.IsConnectedPipeFlowingOut(i - 1)).ToString : Catch : End Try
             msg &= vbCrLf & "  PipeInvertDepth = "
-            Try : msg &= CDbl(stru.PipeInvertDepth(i)).ToString : Catch : End Try
+            Try : msg &= CDbl(stru.PipeInvertDepth(i - 1)).ToString : Catch : End Try
             msg &= vbCrLf & "  PipeCenterDepth = "
-            Try : msg &= CDbl(stru.PipeCenterDepth(i)).ToString : Catch : End Try
+            Try : msg &= CDbl(stru.PipeCenterDepth(i - 1)).ToString : Catch : End Try
             msg &= vbCrLf & "  PipeInnerDiaOrWidth = "
-            Try : msg &= CDbl(stru.PipeInnerDiaOrWidth(i)).ToString : Catch : End Try
+            Try : msg &= CDbl(stru.PipeInnerDiaOrWidth(i - 1)).ToString : Catch : End Try
             msg &= vbCrLf & "  PipeOuterBottomDepth = "
-            Try : msg &= CDbl(stru.PipeOuterBottomDepth(i)).ToString : Catch : End Try
+            Try : msg &= CDbl(stru.PipeOuterBottomDepth(i - 1)).ToString : Catch : End Try
             msg &= vbCrLf & "  PipeOuterTopDepth = "
-            Try : msg &= CDbl(stru.PipeOuterTopDepth(i)).ToString : Catch : End Try
+            Try : msg &= CDbl(stru.PipeOuterTopDepth(i - 1)).ToString : Catch : End Try
             msg &= vbCrLf & "  PipeWallThickness = "
-            Try : msg &= CDbl(stru.PipeWallThickness(i)).ToString : Catch : End Try
+            Try : msg &= CDbl(stru.PipeWallThickness(i - 1)).ToString : Catch : End Try
         Next
 
     End Sub

@@ -36,12 +36,12 @@ Imports Autodesk.AutoCAD.Runtime
 ' fr, en-US, en-Script-Country, en-Script, en-Country, en, where the 2 strings will come from the French 
 ' resource file and the remaining 8 strings will be used from the main resources (en-US).
 
-<Assembly: NeutralResourcesLanguageAttribute("en-US", UltimateResourceFallbackLocation.Main)>
+<Assembly: NeutralResourcesLanguageAttribute("en-US", UltimateResourceFallbackLocation.MainAssembly)>
 
 ' This class specifies that custom arguments should be parsed on command, such as netload.  
 ' If you wish to specify cmd line args use the following sysntax [CommandLineArgs("/customcmdline")]
 ' where /customcmdline is your custom syntax.
-<Assembly: ExtensionApplication(Compatibility.CUIBasicCommandSet)>
+<Assembly: ExtensionApplication(GetType(Compatibility.CUIBasicCommandSet))>
 
 Namespace My
     Module AssemblyInformation
