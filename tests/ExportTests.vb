@@ -105,7 +105,7 @@ Public Class ExportTests
                                                  picked = CStr(Find(Of ComboBox)(form, "ComboNetworkList").SelectedItem)
                                                  Click(form, "Button2")
                                              Case "FormExportFile"
-                                                 report = Find(Of Label)(form, "LabNetworkName").Text
+                                                 report = Find(Of Label)(form, "LabNetworkName").Text & "|" & Find(Of TextBox)(form, "TxtFileName").Text
                                                  Press(form, Keys.Escape)
                                          End Select
                                      End Sub)
@@ -114,7 +114,8 @@ Public Class ExportTests
         End Using
         ' The list starts on Foul Network, the first in order.
         Assert.Equal("Storm Network", picked)
-        Assert.Equal(MDMessages.GetMsg(2002) & "Storm Network", report)
+        ' The file offered at first is the drawing's name with .mdx, in the current folder.
+        Assert.Equal(MDMessages.GetMsg(2002) & "Storm Network|" & Directory.GetCurrentDirectory() & "\Sample.mdx", report)
         Assert.Contains(MDMessages.GetMsg(2015), output)
     End Sub
 

@@ -31,7 +31,7 @@ Imports Autodesk.AutoCAD.Runtime
 ' are translated then only these resources will be used from the satellite assembly and all other resources 
 ' will be used from NeutralResourcesLanguage. For example, say you embed a French resource file containing 
 ' 2 strings and you set NeutralResourcesLanguage to US English, while you have 10 strings in the default resource file. 
-' The statement '<Assembly: NeutralResourcesLanguageAttribute("en-US", UltimateResourceFallbackLocation.Main)> 
+' The statement '<Assembly: NeutralResourcesLanguageAttribute("en-US", UltimateResourceFallbackLocation.MainAssembly)> 
 ' will search in the following order: fr-FR-Script-Country, fr-FR-Script, fr-FR, fr-Script-Country, fr-Script, 
 ' fr, en-US, en-Script-Country, en-Script, en-Country, en, where the 2 strings will come from the French 
 ' resource file and the remaining 8 strings will be used from the main resources (en-US).
