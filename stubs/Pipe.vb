@@ -168,9 +168,11 @@ Namespace Autodesk.AECC.Interop.Pipe
         Friend ReadOnly Element As XElement
         Friend ReadOnly Network As AeccPipeNetwork
 
+        ''' <summary>The part registers itself in the drawing under its handle.</summary>
         Friend Sub New(element As XElement, network As AeccPipeNetwork)
             Me.Element = element
             Me.Network = network
+            network.Database.Parts.Add(HandleValue(Handle), Me)
         End Sub
 
         Public ReadOnly Property Name As String Implements IAeccPipeNetworkPart.Name
@@ -286,14 +288,10 @@ Namespace Autodesk.AECC.Interop.Pipe
             Me.Database = database
             Name = element.@Name
             For Each item As XElement In element.Elements("Structure")
-                Dim part As New AeccStructure(item, Me)
-                Structures.Add(part)
-                database.Parts.Add(AeccNetworkPart.HandleValue(part.Handle), part)
+                Structures.Add(New AeccStructure(item, Me))
             Next
             For Each item As XElement In element.Elements("Pipe")
-                Dim part As New AeccPipe(item, Me)
-                Pipes.Add(part)
-                database.Parts.Add(AeccNetworkPart.HandleValue(part.Handle), part)
+                Pipes.Add(New AeccPipe(item, Me))
             Next
         End Sub
 
@@ -321,11 +319,14 @@ Namespace Autodesk.AECC.Interop.Pipe
                 End If
             Next
             Dim reached As AeccStructure = Nothing
-            While open.Count > 0 AndAlso reached Is Nothing
+            While open.Count > 0
                 Dim current As AeccStructure = open.OrderBy(Function(item) distance(item)).First()
+                If current Is last.StartStructure OrElse current Is last.EndStructure Then
+                    reached = current
+                    Exit While
+                End If
                 open.Remove(current)
                 settled.Add(current)
-                If current Is last.StartStructure OrElse current Is last.EndStructure Then reached = current
                 For Each pipe As AeccPipe In Pipes
                     Dim other As AeccStructure = pipe.OtherEnd(current)
                     If pipe Is first OrElse pipe Is last OrElse other Is Nothing OrElse settled.Contains(other) Then Continue For

@@ -28,7 +28,7 @@ Public Class ExportTests
             Assert.Equal(Math.PI / 4 * diameter ^ 2, Number(pipe, "Area"), 4)
             For Each manhole As String In {"USManhole:Start", "DSManhole:End"}
                 Dim written As XElement = pipe.Element(manhole.Split(":"c)(0))
-                Dim drawnStructure As XElement = XDocument.Load(Sample).Descendants("Structure").Single(Function(s) s.@Handle = drawn.Attribute(manhole.Split(":"c)(1)).Value)
+                Dim drawnStructure As XElement = Joined(Sample, drawn, manhole.Split(":"c)(1))
                 Assert.Equal(drawnStructure.@Name, written.@Name)
                 Assert.Equal(Number(drawnStructure, If(drawnStructure.@Shape = "Box", "Length", "Diameter")) * 1000, Number(written, "Diameter"), 6)
                 Assert.Equal(Number(drawnStructure, "Rim"), Number(written, "CoverLevel"), 6)
@@ -75,7 +75,7 @@ Public Class ExportTests
             Dim diameter As Double = Number(drawn, "Diameter")
             Dim upstream As Double = Number(drawn, "StartPoint", 2) - diameter / 2
             Dim downstream As Double = Number(drawn, "EndPoint", 2) - diameter / 2
-            Dim manholes As XElement() = {"Start", "End"}.Select(Function(joint) XDocument.Load(Sample).Descendants("Structure").Single(Function(s) s.@Handle = drawn.Attribute(joint).Value)).ToArray()
+            Dim manholes As XElement() = {"Start", "End"}.Select(Function(joint) Joined(Sample, drawn, joint)).ToArray()
             Assert.Equal(diameter * 1000, Double.Parse(lines(at + 6)), 6)
             Assert.Equal(upstream - downstream, Double.Parse(lines(at + 7)), 4)
             Assert.Equal({upstream, Number(manholes(0), "Rim"), downstream, Number(manholes(1), "Rim")}.Select(Function(value) Math.Round(value, 4)), {18, 22, 25, 26}.Select(Function(offset) Math.Round(Double.Parse(lines(at + offset)), 4)))

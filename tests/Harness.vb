@@ -65,6 +65,11 @@ Public Module Harness
         Return XDocument.Load(drawing).Descendants().Single(Function(e) e.@Name = name AndAlso e.Name <> "Network")
     End Function
 
+    ''' <summary>The structure at the pipe element's Start or End.</summary>
+    Public Function Joined(drawing As String, pipe As XElement, joint As String) As XElement
+        Return XDocument.Load(drawing).Descendants("Structure").Single(Function(s) s.@Handle = pipe.Attribute(joint).Value)
+    End Function
+
     Public Function Number(element As XElement, name As String, Optional index As Integer = 0) As Double
         Return Double.Parse(element.Attribute(name).Value.Split(","c)(index), Globalization.CultureInfo.InvariantCulture)
     End Function
@@ -94,7 +99,7 @@ Public NotInheritable Class Dialogs
         For Each form As Form In Application.OpenForms.Cast(Of Form).ToList()
             If form.Visible AndAlso answered.Add(form) Then
                 Dim message As FieldInfo = form.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                Shown.Add(If(message Is Nothing, form.Text, CStr(message?.GetValue(form))))
+                Shown.Add(If(message Is Nothing, form.Text, CStr(message.GetValue(form))))
                 form.BeginInvoke(New Action(Sub()
                                                 Try
                                                     answer(form)
