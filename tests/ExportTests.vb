@@ -5,8 +5,15 @@ Public Class ExportTests
     <Fact>
     Public Sub ExportFile_WritesTheNetworkToAnMdxFile()
         Dim file As String = TempFile(".mdx")
-        Dim shown As List(Of String) = Export(Sample, "Storm Network", file)
+        Dim report As New List(Of String())
+        Dim shown As List(Of String) = Export(Sample, "Storm Network", file, report)
         Assert.Equal({MDMessages.GetMsg(2009), MDMessages.GetMsg(2000), MDMessages.GetMsg(2022)}, shown)
+        ' The report shown before OK: each branch from its top structure down, then what is left out.
+        Dim branch As String = MDMessages.GetMsg(2032) & " ", at As String = " " & MDMessages.GetMsg(2019) & " ", pipeLine As String = "  " & MDMessages.GetMsg(2033) & " "
+        Assert.Equal({MDMessages.GetMsg(2002) & "Storm Network"}, report(0))
+        Assert.Equal({"", branch & "1", at & "MH1", pipeLine & "S1.000", at & "MH2", pipeLine & "S1.001", at & "MH3", pipeLine & "S1.002", at & "MH4", pipeLine & "S1.003", at & "MH5",
+                      "", branch & "2", at & "MH6", pipeLine & "S2.000", at & "MH7", pipeLine & "S2.001", at & "MH3"}, report(1))
+        Assert.Equal({"", "1 " & MDMessages.GetMsg(2020), "  Lateral", "", "1 " & MDMessages.GetMsg(2021), "  Gully"}, report(2))
         Dim network As XElement = XDocument.Load(file).Root.Element("Site").Element("Networks").Element("Network")
         Assert.Equal("Storm Network", network.@Name)
         Assert.Equal("S", network.@PipePrefix)

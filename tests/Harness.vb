@@ -41,14 +41,16 @@ Public Module Harness
         form.DialogResult = DialogResult.OK
     End Sub
 
-    ''' <summary>Runs MDEXPORTFILE: picks the network from the list, takes the file name, answers OK to each message.</summary>
-    Public Function Export(drawing As String, network As String, fileName As String) As List(Of String)
+    ''' <summary>Runs MDEXPORTFILE: picks the network from the list, takes the file name, answers OK to each message.
+    ''' The report, where asked for, gets the selected network's label and the lines of the two lists.</summary>
+    Public Function Export(drawing As String, network As String, fileName As String, Optional report As List(Of String()) = Nothing) As List(Of String)
         Using dialogs As New Dialogs(Sub(form)
                                          Select Case form.Name
                                              Case "FormSelectNetwork"
                                                  Find(Of ComboBox)(form, "ComboNetworkList").SelectedItem = network
                                                  Click(form, "Button2")
                                              Case "FormExportFile"
+                                                 report?.AddRange({New String() {Find(Of Label)(form, "LabNetworkName").Text}, Find(Of TextBox)(form, "TxtPartsToExport").Lines, Find(Of TextBox)(form, "TxtPartsNotToExport").Lines})
                                                  Find(Of TextBox)(form, "TxtFileName").Text = fileName
                                                  Click(form, "BtnOK")
                                              Case Else
