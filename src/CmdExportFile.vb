@@ -100,6 +100,7 @@ Public Class CmdExportFile
                ReDim Preserve varr(1)
                varr(1) = "000"
             End If
+            If Not IsNumeric(Replace(varr(0), DSprefix, "")) OrElse Not IsNumeric(varr(1)) Then Continue For
             Try
                Dim bFound As Boolean = False
                For br = 0 To UBound(BrchArr)
@@ -158,15 +159,15 @@ Public Class CmdExportFile
                   End Try
                MDBranches.Add(New MDBranch(CInt(BrchArr(I)), 1))
                If pipexx.FlowDirection = AeccPipeFlowDirection.aeccFlowPipeEndToStart Then
-                  MDBranches(I)._Structures.Add(st2)
-                  MDBranches(I)._Structures.Add(st1)
+                  MDBranches.Last()._Structures.Add(st2)
+                  MDBranches.Last()._Structures.Add(st1)
                Else
-                  MDBranches(I)._Structures.Add(st1)
-                  MDBranches(I)._Structures.Add(st2)
+                  MDBranches.Last()._Structures.Add(st1)
+                  MDBranches.Last()._Structures.Add(st2)
                End If
 
-               MDBranches(I)._SubBranchesEndingAtThisStructure.Add(Nothing)
-               MDBranches(I)._SubBranchesEndingAtThisStructure.Add(Nothing)
+               MDBranches.Last()._SubBranchesEndingAtThisStructure.Add(Nothing)
+               MDBranches.Last()._SubBranchesEndingAtThisStructure.Add(Nothing)
          Else
             Dim startPipe = myPipes.Item(PName1)
             Dim endPipe = myPipes.Item(PName2)
@@ -189,19 +190,19 @@ Public Class CmdExportFile
 
          End Try
          If edStr Is Nothing Then
-            MDBranches(I)._Structures.Add(Nothing)
+            MDBranches.Last()._Structures.Add(Nothing)
          Else
             If edStr.Handle.Equals(struText.Handle) Then
-               MDBranches(I)._Structures.Add(st)
+               MDBranches.Last()._Structures.Add(st)
             Else
-               MDBranches(I)._Structures.Add(edStr)
+               MDBranches.Last()._Structures.Add(edStr)
             End If
          End If
-            MDBranches(I)._SubBranchesEndingAtThisStructure.Add(Nothing)
+            MDBranches.Last()._SubBranchesEndingAtThisStructure.Add(Nothing)
             For structIndex = 1 To c2.Length - 1 Step 2
             struTwo = c2(structIndex)
-            MDBranches(I)._Structures.Add(struTwo)
-            MDBranches(I)._SubBranchesEndingAtThisStructure.Add(Nothing)
+            MDBranches.Last()._Structures.Add(struTwo)
+            MDBranches.Last()._SubBranchesEndingAtThisStructure.Add(Nothing)
          Next
             Dim st3 As AeccStructure = Nothing
             Dim ed3 As AeccStructure = Nothing
@@ -217,15 +218,15 @@ Public Class CmdExportFile
 
          End Try
          If ed3 Is Nothing Then
-            MDBranches(I)._Structures.Add(Nothing)
+            MDBranches.Last()._Structures.Add(Nothing)
          Else
             If ed3.Handle.Equals(struLast.Handle) Then
-               MDBranches(I)._Structures.Add(st3)
+               MDBranches.Last()._Structures.Add(st3)
             Else
-               MDBranches(I)._Structures.Add(ed3)
+               MDBranches.Last()._Structures.Add(ed3)
             End If
          End If
-            MDBranches(I)._SubBranchesEndingAtThisStructure.Add(Nothing)
+            MDBranches.Last()._SubBranchesEndingAtThisStructure.Add(Nothing)
          End If
          Catch
             MsgBox(MDMessages.GetMsg(2100) + " " + PName1 + " " + MDMessages.GetMsg(2101) + " " + PName2 + vbCrLf + MDMessages.GetMsg(2102))
@@ -359,7 +360,7 @@ divBreak1:
             xmlwritterSet.OmitXmlDeclaration = True
             xmlwritterSet.Encoding = Encoding.UTF8
             xmlwritterSet.Indent = True
-            Dim writer As XmlWriter = XmlWriter.Create(frmFW.TxtFileName.Text, xmlwritterSet)
+            Using writer As XmlWriter = XmlWriter.Create(frmFW.TxtFileName.Text, xmlwritterSet)
 
             writer.WriteStartElement("MicroDrainage")
             writer.WriteStartElement("Author")
@@ -396,6 +397,7 @@ divBreak1:
             writer.WriteEndElement()
             writer.WriteEndDocument()
             writer.Close()
+            End Using
          Catch es As System.Exception
             MessageBox.Show(MDMessages.GetMsg(2103) + " " & es.Message, "MDLink", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
@@ -471,7 +473,7 @@ divBreak1:
          Dim ParentObr As MDBranch = MDBranches(Obr._ParentBranch - 1)
          Dim CheckStruc As AeccStructure = Obr._Structures.Last()
          For y = 0 To (ParentObr._Structures.Count - 1)
-            If CType(CheckStruc, IAeccStructure).Name = CType(ParentObr._Structures(y), IAeccStructure).Name Then
+            If ParentObr._Structures(y) IsNot Nothing AndAlso CType(CheckStruc, IAeccStructure).Name = CType(ParentObr._Structures(y), IAeccStructure).Name Then
                'get y index and find last Indice cause we are searching
                If y > ParentObr._Indices.Count - 1 Then
                   Obr._DSIndices.Add(0)
@@ -529,8 +531,11 @@ divBreak1:
             End Try
             Dim bReverse As Boolean = False
          If pipexx.FlowDirection = AeccPipeFlowDirection.aeccFlowPipeEndToStart Then bReverse = True
+         Try
             Dim d1 As New Autodesk.AutoCAD.Geometry.Point2d((CType(StartStr.Position, IAeccPoint3d).X), (CType(StartStr.Position, IAeccPoint3d).Y))
-            Dim d2 As New Autodesk.AutoCAD.Geometry.Point2d((CType(StartStr.Position, IAeccPoint3d).X), (CType(StartStr.Position, IAeccPoint3d).Y))
+            Dim d2 As New Autodesk.AutoCAD.Geometry.Point2d((CType(EndtStr.Position, IAeccPoint3d).X), (CType(EndtStr.Position, IAeccPoint3d).Y))
+         Catch
+         End Try
          writer.WriteStartElement("Pipe")
          writer.WriteAttributeString("Index", CType(vbr._Indices(j), String))
          writer.WriteAttributeString("DSPipeIndex", CType(vbr._DSIndices(j), String))
@@ -779,10 +784,10 @@ divBreak1:
          sw.WriteLine("Pipe " & pipeNumber)
          sw.WriteLine(" 0")
          sw.WriteLine(" " & pipeNumber)
-         sw.WriteLine(" " & pipexx.Length2D.ToString("F4"))
+         sw.WriteLine(" " & pipexx.Length2D.ToString("F4", numFormat))
          sw.WriteLine(" 0")
          sw.WriteLine(" 0")
-         sw.WriteLine(" " & pipexx.InnerDiameterOrWidth * 1000)
+         sw.WriteLine(" " & (pipexx.InnerDiameterOrWidth * 1000).ToString(numFormat))
          Dim USIL As Double = 0.0
          Dim DSIL As Double = 0.0
          If bReverse = True Then
@@ -792,7 +797,7 @@ divBreak1:
             USIL = CType(pipexx.StartPoint, IAeccPoint3d).Z - (pipexx.InnerHeight / 2)
             DSIL = CType(pipexx.EndPoint, IAeccPoint3d).Z - (pipexx.InnerHeight / 2)
          End If
-         sw.WriteLine(" " & (USIL - DSIL).ToString("F4"))
+         sw.WriteLine(" " & (USIL - DSIL).ToString("F4", numFormat))
          sw.WriteLine(" 0")
          sw.WriteLine(" 0")
          sw.WriteLine(" 0")
@@ -803,20 +808,20 @@ divBreak1:
          sw.WriteLine(" 0")
          sw.WriteLine(" 0")
          sw.WriteLine(" 0")
-         sw.WriteLine(" " & USIL.ToString("F4"))
+         sw.WriteLine(" " & USIL.ToString("F4", numFormat))
          sw.WriteLine(" 0")
          sw.WriteLine(" 0")
-         sw.WriteLine(" " & (pipexx.InnerHeight * 1000).ToString())
+         sw.WriteLine(" " & (pipexx.InnerHeight * 1000).ToString(numFormat))
          Try
-            sw.WriteLine(" " & CType(StartStr, IAeccStructure).RimElevation.ToString("F4"))
+            sw.WriteLine(" " & CType(StartStr, IAeccStructure).RimElevation.ToString("F4", numFormat))
             Catch
             sw.WriteLine(" 0")
             End Try
          sw.WriteLine(" 0")
          sw.WriteLine(" 0")
-         sw.WriteLine(" " & DSIL.ToString("F4"))
+         sw.WriteLine(" " & DSIL.ToString("F4", numFormat))
          Try
-            sw.WriteLine(" " & CType(EndtStr, IAeccStructure).RimElevation.ToString("F4"))
+            sw.WriteLine(" " & CType(EndtStr, IAeccStructure).RimElevation.ToString("F4", numFormat))
             Catch
             sw.WriteLine(" 0")
             End Try
@@ -847,16 +852,16 @@ divBreak1:
          Try
             If bReverse Then
                If CType(EndtStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  sw.WriteLine(" " & CType(EndtStr, IAeccStructure).StructureInnerLength * 1000)
+                  sw.WriteLine(" " & (CType(EndtStr, IAeccStructure).StructureInnerLength * 1000).ToString(numFormat))
                Else
-                  sw.WriteLine(" " & CType(EndtStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000)
+                  sw.WriteLine(" " & (CType(EndtStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
                End If
 
             Else
                If CType(StartStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  sw.WriteLine(" " & CType(StartStr, IAeccStructure).StructureInnerLength * 1000)
+                  sw.WriteLine(" " & (CType(StartStr, IAeccStructure).StructureInnerLength * 1000).ToString(numFormat))
                Else
-                  sw.WriteLine(" " & CType(StartStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000)
+                  sw.WriteLine(" " & (CType(StartStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
                End If
             End If
 
@@ -866,15 +871,15 @@ divBreak1:
          Try
             If bReverse Then
                If CType(StartStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  sw.WriteLine(" " & CType(StartStr, IAeccStructure).StructureInnerLength * 1000)
+                  sw.WriteLine(" " & (CType(StartStr, IAeccStructure).StructureInnerLength * 1000).ToString(numFormat))
                Else
-                  sw.WriteLine(" " & CType(StartStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000)
+                  sw.WriteLine(" " & (CType(StartStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
                End If
             Else
                If CType(EndtStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  sw.WriteLine(" " & CType(EndtStr, IAeccStructure).StructureInnerLength * 1000)
+                  sw.WriteLine(" " & (CType(EndtStr, IAeccStructure).StructureInnerLength * 1000).ToString(numFormat))
                Else
-                  sw.WriteLine(" " & CType(EndtStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000)
+                  sw.WriteLine(" " & (CType(EndtStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
                End If
             End If
 
@@ -884,13 +889,13 @@ divBreak1:
          Try
             If bReverse Then
                If CType(EndtStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  sw.WriteLine(" " & CType(EndtStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000)
+                  sw.WriteLine(" " & (CType(EndtStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
                Else
                   sw.WriteLine(" 0")
                End If
             Else
                If CType(StartStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  sw.WriteLine(" " & CType(StartStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000)
+                  sw.WriteLine(" " & (CType(StartStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
                Else
                   sw.WriteLine(" 0")
                End If
@@ -901,13 +906,13 @@ divBreak1:
          Try
             If bReverse Then
                If CType(StartStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  sw.WriteLine(" " & CType(StartStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000)
+                  sw.WriteLine(" " & (CType(StartStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
                Else
                   sw.WriteLine(" 0")
                End If
             Else
                If CType(EndtStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  sw.WriteLine(" " & CType(EndtStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000)
+                  sw.WriteLine(" " & (CType(EndtStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
                Else
                   sw.WriteLine(" 0")
                End If
@@ -923,24 +928,24 @@ divBreak1:
          sw.WriteLine(" 0")
          sw.WriteLine(" 3000")
          If bReverse Then
-            sw.WriteLine(" " & CType(pipexx.EndPoint, IAeccPoint3d).X.ToString("F4"))
+            sw.WriteLine(" " & CType(pipexx.EndPoint, IAeccPoint3d).X.ToString("F4", numFormat))
          Else
-            sw.WriteLine(" " & CType(pipexx.StartPoint, IAeccPoint3d).X.ToString("F4"))
+            sw.WriteLine(" " & CType(pipexx.StartPoint, IAeccPoint3d).X.ToString("F4", numFormat))
          End If
          If bReverse Then
-            sw.WriteLine(" " & CType(pipexx.EndPoint, IAeccPoint3d).Y.ToString("F4"))
+            sw.WriteLine(" " & CType(pipexx.EndPoint, IAeccPoint3d).Y.ToString("F4", numFormat))
          Else
-            sw.WriteLine(" " & CType(pipexx.StartPoint, IAeccPoint3d).Y.ToString("F4"))
+            sw.WriteLine(" " & CType(pipexx.StartPoint, IAeccPoint3d).Y.ToString("F4", numFormat))
          End If
          If bReverse Then
-            sw.WriteLine(" " & CType(pipexx.StartPoint, IAeccPoint3d).X.ToString("F4"))
+            sw.WriteLine(" " & CType(pipexx.StartPoint, IAeccPoint3d).X.ToString("F4", numFormat))
          Else
-            sw.WriteLine(" " & CType(pipexx.EndPoint, IAeccPoint3d).X.ToString("F4"))
+            sw.WriteLine(" " & CType(pipexx.EndPoint, IAeccPoint3d).X.ToString("F4", numFormat))
          End If
          If bReverse Then
-            sw.WriteLine(" " & CType(pipexx.StartPoint, IAeccPoint3d).Y.ToString("F4"))
+            sw.WriteLine(" " & CType(pipexx.StartPoint, IAeccPoint3d).Y.ToString("F4", numFormat))
          Else
-            sw.WriteLine(" " & CType(pipexx.EndPoint, IAeccPoint3d).Y.ToString("F4"))
+            sw.WriteLine(" " & CType(pipexx.EndPoint, IAeccPoint3d).Y.ToString("F4", numFormat))
          End If
          sw.WriteLine(" 1")
          sw.WriteLine(" 0")

@@ -168,8 +168,8 @@ Public Class FormSelectNetwork
         Dim struthndl As String = ""
 
         GetStructClosestTo = False
-        ' Requires a selected network, because SelectedItem is not checked here.
-        Dim sNetwork As String = ComboNetworkList.SelectedItem.ToString
+        ' With no network selected (an empty list), no network matches and no structure is found.
+        Dim sNetwork As String = ComboNetworkList.SelectedItem?.ToString
         Dim pipeNetwork As AeccPipeNetwork = Nothing
         Dim pipeNetIt As AeccPipeNetworks = pipeDB.PipeNetworks
         Dim structures As AeccStructures = Nothing

@@ -88,6 +88,15 @@ Public Class ExportTests
             Assert.Equal({upstream, Number(manholes(0), "Rim"), downstream, Number(manholes(1), "Rim")}.Select(Function(value) Math.Round(value, 4)), {18, 22, 25, 26}.Select(Function(offset) Math.Round(Double.Parse(lines(at + offset)), 4)))
             Assert.Equal({manholes(0).@Name, manholes(1).@Name}, {lines(at + 27), lines(at + 28)})
         Next
+        ' Where the culture's decimal separator is a comma, the numbers still take a dot; only the date differs.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Export(Sample, "Storm Network", file)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.Equal(lines.Skip(2), IO.File.ReadAllLines(file).Skip(2))
     End Sub
 
     <Fact>
@@ -135,6 +144,13 @@ Public Class ExportTests
         Assert.Equal({"1.000", "2.000", "3.000", "2.001", "1.001", "1.002", "4.000"}, pipes.Select(Function(p) p.@PipeNumber))
         Assert.Equal({"0", "1", "2", "3", "4", "5", "6"}, pipes.Select(Function(p) p.@Index))
         Assert.Equal({"4", "3", "3", "4", "5", "0", "0"}, pipes.Select(Function(p) p.@DSPipeIndex))
+        ' In Gaps, S1.000 has no structure at its head, branch 2 has no path, and Spur and S1.new are no
+        ' numbered pipes: branch 3 is still built and joins branch 1 at J1.
+        Assert.Equal({MDMessages.GetMsg(2009), MDMessages.GetMsg(2100) & " S2.000 " & MDMessages.GetMsg(2101) & " S2.001" & vbCrLf & MDMessages.GetMsg(2102), MDMessages.GetMsg(2000), MDMessages.GetMsg(2022)}, Export(Branches, "Gaps", file))
+        pipes = XDocument.Load(file).Descendants("Pipe").ToArray()
+        Assert.Equal({"1.000", "3.000", "1.001"}, pipes.Select(Function(p) p.@PipeNumber))
+        Assert.Equal({"2", "2", "0"}, pipes.Select(Function(p) p.@DSPipeIndex))
+        Assert.Equal({"", "J1"}, {pipes(0).Element("USManhole").@Name, pipes(0).Element("DSManhole").@Name})
     End Sub
 
 End Class

@@ -29,6 +29,23 @@ Public Class SelectNetworkTests
         Assert.Equal("Storm Network", form.m_sSelItem)
         ' MH3 stands at 1080,2010 and MH5 at 1160,2000.
         Assert.Equal({"1A3", "1A5"}, {form.m_sStruct, form.m_eStruct})
+        ' A drawing with no network: the list stays empty, and a pick finds no structure.
+        Dim empty As String = TempFile(".xml")
+        File.WriteAllText(empty, "<Drawing />")
+        Host.Start(empty, New StringReader("1079,2011" & vbLf), New StringWriter())
+        form = New FormSelectNetwork()
+        Using dialogs As New Dialogs(Sub(shown)
+                                         If shown IsNot form Then
+                                             OK(shown)
+                                             Return
+                                         End If
+                                         Click(form, "Button4")
+                                         Click(form, "Button2")
+                                         form.Close()
+                                     End Sub)
+            Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(form)
+            Assert.Equal({MDMessages.GetMsg(2009), MDMessages.GetMsg(2108)}, dialogs.Shown)
+        End Using
     End Sub
 
 End Class
