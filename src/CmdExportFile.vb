@@ -35,10 +35,8 @@ Public Class CmdExportFile
       nfiDefault.NumberDecimalDigits = 3
 
       'Ισαποστασιακός αλγόριθμος
-      Dim sing_pipes As New List(Of Integer)
       Dim myPipes As AeccPipes = myNet.Pipes()
       Dim I As Integer
-      Dim bPipeCalcFound = False
       Dim DSprefix As String = ""
 
       Dim v1 As Object = Nothing
@@ -146,19 +144,19 @@ Public Class CmdExportFile
       End Try
       Try
          If PName1.Equals(PName2) Then
-               Dim pipexx = myPipes.Item(PName1)
+               Dim pipe = myPipes.Item(PName1)
                Dim st1 As AeccStructure = Nothing
                Dim st2 As AeccStructure = Nothing
                Try
-                  st1 = pipexx.StartStructure
+                  st1 = pipe.StartStructure
                   Catch
                   End Try
                Try
-                  st2 = pipexx.EndStructure
+                  st2 = pipe.EndStructure
                   Catch
                   End Try
                MDBranches.Add(New MDBranch(CInt(BrchArr(I)), 1))
-               If pipexx.FlowDirection = AeccPipeFlowDirection.aeccFlowPipeEndToStart Then
+               If pipe.FlowDirection = AeccPipeFlowDirection.aeccFlowPipeEndToStart Then
                   MDBranches.Last()._Structures.Add(st2)
                   MDBranches.Last()._Structures.Add(st1)
                Else
@@ -291,12 +289,12 @@ divBreak1:
       Dim PipesList As New List(Of String)
 
       For Each bPipe As AeccPipe In myNet.Pipes()
-         PipesList.Add(CType(bPipe, IAeccPipe).Name)
+         PipesList.Add(bPipe.Name)
       Next
       Dim structList As New List(Of String)
 
       For Each bStruct As AeccStructure In myNet.Structures
-         structList.Add(CType(bStruct, IAeccStructure).Name)
+         structList.Add(bStruct.Name)
       Next
 
 
@@ -315,7 +313,7 @@ divBreak1:
             For pipes As Integer = 0 To (vbr._NumPipes - 1)
                Dim strStart As String = MDMessages.GetMsg(2018) 'Structure
                Try
-                  strStart = CType(vbr._Structures(pipes), IAeccStructure).Name
+                  strStart = vbr._Structures(pipes).Name
                   structList.Remove(strStart)
                Catch
 
@@ -330,7 +328,7 @@ divBreak1:
             Next
             Dim strEnd As String = MDMessages.GetMsg(2018)
             Try
-               strEnd = CType(vbr._Structures(vbr._NumPipes), IAeccStructure).Name
+               strEnd = vbr._Structures(vbr._NumPipes).Name
                structList.Remove(strEnd)
             Catch
 
@@ -473,7 +471,7 @@ divBreak1:
          Dim ParentObr As MDBranch = MDBranches(Obr._ParentBranch - 1)
          Dim CheckStruc As AeccStructure = Obr._Structures.Last()
          For y = 0 To (ParentObr._Structures.Count - 1)
-            If ParentObr._Structures(y) IsNot Nothing AndAlso CType(CheckStruc, IAeccStructure).Name = CType(ParentObr._Structures(y), IAeccStructure).Name Then
+            If ParentObr._Structures(y) IsNot Nothing AndAlso CheckStruc.Name = ParentObr._Structures(y).Name Then
                'get y index and find last Indice cause we are searching
                If y > ParentObr._Indices.Count - 1 Then
                   Obr._DSIndices.Add(0)
@@ -511,9 +509,9 @@ divBreak1:
             Next
          End If
          pipeNumber = MDBranch.PipeName(vbr._BranchNumber, Int1, numFormat)
-         Dim pipexx As AeccPipe = Nothing
+         Dim pipe As AeccPipe = Nothing
          Try
-      pipexx = network.Pipes.Item(pipePrefix & pipeNumber)
+      pipe = network.Pipes.Item(pipePrefix & pipeNumber)
          Catch
             Continue For
          End Try
@@ -521,39 +519,34 @@ divBreak1:
 
          Dim StartStr As AeccStructure = Nothing
          Try
-            StartStr = network.Structures.Item(CType(vbr._Structures(j), IAeccStructure).Name)
+            StartStr = network.Structures.Item(vbr._Structures(j).Name)
             Catch
             End Try
-         Dim EndtStr As AeccStructure = Nothing
+         Dim EndStr As AeccStructure = Nothing
          Try
-            EndtStr = network.Structures.Item(CType(vbr._Structures(j + 1), IAeccStructure).Name)
+            EndStr = network.Structures.Item(vbr._Structures(j + 1).Name)
             Catch
             End Try
             Dim bReverse As Boolean = False
-         If pipexx.FlowDirection = AeccPipeFlowDirection.aeccFlowPipeEndToStart Then bReverse = True
-         Try
-            Dim d1 As New Autodesk.AutoCAD.Geometry.Point2d((CType(StartStr.Position, IAeccPoint3d).X), (CType(StartStr.Position, IAeccPoint3d).Y))
-            Dim d2 As New Autodesk.AutoCAD.Geometry.Point2d((CType(EndtStr.Position, IAeccPoint3d).X), (CType(EndtStr.Position, IAeccPoint3d).Y))
-         Catch
-         End Try
+         If pipe.FlowDirection = AeccPipeFlowDirection.aeccFlowPipeEndToStart Then bReverse = True
          writer.WriteStartElement("Pipe")
          writer.WriteAttributeString("Index", CType(vbr._Indices(j), String))
          writer.WriteAttributeString("DSPipeIndex", CType(vbr._DSIndices(j), String))
          writer.WriteAttributeString("PipeNumber", pipeNumber)
-         Dim dL As String = pipexx.Length2D.ToString("F4")
+         Dim dL As String = pipe.Length2D.ToString("F4")
          dL = dL.Replace(",", ".")
          writer.WriteAttributeString("Length", dL)
-         Dim Diameter As String = (pipexx.InnerDiameterOrWidth * 1000).ToString()
+         Dim Diameter As String = (pipe.InnerDiameterOrWidth * 1000).ToString()
          Diameter = Diameter.Replace(",", ".")
          writer.WriteAttributeString("Diameter", Diameter)
          Dim USIL As Double = 0.0
          Dim DSIL As Double = 0.0
          If bReverse = True Then
-            USIL = CType(pipexx.EndPoint, IAeccPoint3d).Z - (pipexx.InnerHeight / 2)
-            DSIL = CType(pipexx.StartPoint, IAeccPoint3d).Z - (pipexx.InnerHeight / 2)
+            USIL = pipe.EndPoint.Z - (pipe.InnerHeight / 2)
+            DSIL = pipe.StartPoint.Z - (pipe.InnerHeight / 2)
          Else
-            USIL = CType(pipexx.StartPoint, IAeccPoint3d).Z - (pipexx.InnerHeight / 2)
-            DSIL = CType(pipexx.EndPoint, IAeccPoint3d).Z - (pipexx.InnerHeight / 2)
+            USIL = pipe.StartPoint.Z - (pipe.InnerHeight / 2)
+            DSIL = pipe.EndPoint.Z - (pipe.InnerHeight / 2)
          End If
          Dim sFall As String = (USIL - DSIL).ToString("F4")
          sFall = sFall.Replace(",", ".")
@@ -565,7 +558,7 @@ divBreak1:
             Dim acHandle As Handle
             Dim acObjectId As ObjectId
             acdb = HostApplicationServices.WorkingDatabase
-            acHandle = New Handle(Long.Parse(pipexx.Handle, System.Globalization.NumberStyles.AllowHexSpecifier))
+            acHandle = New Handle(Long.Parse(pipe.Handle, System.Globalization.NumberStyles.AllowHexSpecifier))
             acObjectId = acdb.GetObjectId(False, acHandle, 0)
             Using trans1 As Transaction = Core.Application.DocumentManager.MdiActiveDocument.TransactionManager.StartTransaction
                pipeObj = CType(trans1.GetObject(acObjectId, OpenMode.ForRead), Autodesk.Civil.DatabaseServices.Pipe)
@@ -588,18 +581,18 @@ divBreak1:
          Dim USHName As String = ""
          Try
             If bReverse = True Then
-               USHName = CType(EndtStr, IAeccStructure).Name
-               If CType(EndtStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  USHDia = CType(EndtStr, IAeccStructure).StructureInnerLength * 1000
+               USHName = EndStr.Name
+               If EndStr.BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
+                  USHDia = EndStr.StructureInnerLength * 1000
                Else
-                  USHDia = CType(EndtStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000
+                  USHDia = EndStr.StructureInnerDiameterOrWidth * 1000
                End If
             Else
-               USHName = CType(StartStr, IAeccStructure).Name
-               If CType(StartStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  USHDia = CType(StartStr, IAeccStructure).StructureInnerLength * 1000
+               USHName = StartStr.Name
+               If StartStr.BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
+                  USHDia = StartStr.StructureInnerLength * 1000
                Else
-                  USHDia = CType(StartStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000
+                  USHDia = StartStr.StructureInnerDiameterOrWidth * 1000
                End If
             End If
 
@@ -611,13 +604,13 @@ divBreak1:
          Dim USCL As Double = 0.0
          Try
             If bReverse Then
-               USE = CType(CType(EndtStr, IAeccStructure).Position, IAeccPoint3d).X
-               USN = CType(CType(EndtStr, IAeccStructure).Position, IAeccPoint3d).Y
-               USCL = CType(EndtStr, IAeccStructure).RimElevation
+               USE = EndStr.Position.X
+               USN = EndStr.Position.Y
+               USCL = EndStr.RimElevation
             Else
-               USE = CType(CType(StartStr, IAeccStructure).Position, IAeccPoint3d).X
-               USN = CType(CType(StartStr, IAeccStructure).Position, IAeccPoint3d).Y
-               USCL = CType(StartStr, IAeccStructure).RimElevation
+               USE = StartStr.Position.X
+               USN = StartStr.Position.Y
+               USCL = StartStr.RimElevation
             End If
             Catch
             End Try
@@ -648,24 +641,24 @@ divBreak1:
          USCL = 0.0
          Try
             If bReverse Then
-               USHName = CType(StartStr, IAeccStructure).Name
-               USE = CType(CType(StartStr, IAeccStructure).Position, IAeccPoint3d).X
-               USN = CType(CType(StartStr, IAeccStructure).Position, IAeccPoint3d).Y
-               USCL = CType(StartStr, IAeccStructure).RimElevation
-               If CType(StartStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  USHDia = CType(StartStr, IAeccStructure).StructureInnerLength * 1000
+               USHName = StartStr.Name
+               USE = StartStr.Position.X
+               USN = StartStr.Position.Y
+               USCL = StartStr.RimElevation
+               If StartStr.BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
+                  USHDia = StartStr.StructureInnerLength * 1000
                Else
-                  USHDia = CType(StartStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000
+                  USHDia = StartStr.StructureInnerDiameterOrWidth * 1000
                End If
             Else
-               USHName = CType(EndtStr, IAeccStructure).Name
-               USE = CType(CType(EndtStr, IAeccStructure).Position, IAeccPoint3d).X
-               USN = CType(CType(EndtStr, IAeccStructure).Position, IAeccPoint3d).Y
-               USCL = CType(EndtStr, IAeccStructure).RimElevation
-               If CType(EndtStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  USHDia = CType(EndtStr, IAeccStructure).StructureInnerLength * 1000
+               USHName = EndStr.Name
+               USE = EndStr.Position.X
+               USN = EndStr.Position.Y
+               USCL = EndStr.RimElevation
+               If EndStr.BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
+                  USHDia = EndStr.StructureInnerLength * 1000
                Else
-                  USHDia = CType(EndtStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000
+                  USHDia = EndStr.StructureInnerDiameterOrWidth * 1000
                End If
             End If
          Catch
@@ -764,38 +757,38 @@ divBreak1:
             Next
          End If
          pipeNumber = MDBranch.PipeName(vbr._BranchNumber, Int1, numFormat)
-         Dim pipexx = network.Pipes.Item(pipePrefix & pipeNumber)
+         Dim pipe = network.Pipes.Item(pipePrefix & pipeNumber)
          Dim StartStr As AeccStructure = Nothing
          Try
-            StartStr = network.Structures.Item(CType(vbr._Structures(j), IAeccStructure).Name)
+            StartStr = network.Structures.Item(vbr._Structures(j).Name)
          Catch
 
          End Try
 
-         Dim EndtStr As AeccStructure = Nothing
+         Dim EndStr As AeccStructure = Nothing
          Try
-            EndtStr = network.Structures.Item(CType(vbr._Structures(j + 1), IAeccStructure).Name)
+            EndStr = network.Structures.Item(vbr._Structures(j + 1).Name)
          Catch
 
          End Try
          Dim bReverse As Boolean = False
-         If pipexx.FlowDirection = AeccPipeFlowDirection.aeccFlowPipeEndToStart Then bReverse = True
+         If pipe.FlowDirection = AeccPipeFlowDirection.aeccFlowPipeEndToStart Then bReverse = True
 
          sw.WriteLine("Pipe " & pipeNumber)
          sw.WriteLine(" 0")
          sw.WriteLine(" " & pipeNumber)
-         sw.WriteLine(" " & pipexx.Length2D.ToString("F4", numFormat))
+         sw.WriteLine(" " & pipe.Length2D.ToString("F4", numFormat))
          sw.WriteLine(" 0")
          sw.WriteLine(" 0")
-         sw.WriteLine(" " & (pipexx.InnerDiameterOrWidth * 1000).ToString(numFormat))
+         sw.WriteLine(" " & (pipe.InnerDiameterOrWidth * 1000).ToString(numFormat))
          Dim USIL As Double = 0.0
          Dim DSIL As Double = 0.0
          If bReverse = True Then
-            USIL = CType(pipexx.EndPoint, IAeccPoint3d).Z - (pipexx.InnerHeight / 2)
-            DSIL = CType(pipexx.StartPoint, IAeccPoint3d).Z - (pipexx.InnerHeight / 2)
+            USIL = pipe.EndPoint.Z - (pipe.InnerHeight / 2)
+            DSIL = pipe.StartPoint.Z - (pipe.InnerHeight / 2)
          Else
-            USIL = CType(pipexx.StartPoint, IAeccPoint3d).Z - (pipexx.InnerHeight / 2)
-            DSIL = CType(pipexx.EndPoint, IAeccPoint3d).Z - (pipexx.InnerHeight / 2)
+            USIL = pipe.StartPoint.Z - (pipe.InnerHeight / 2)
+            DSIL = pipe.EndPoint.Z - (pipe.InnerHeight / 2)
          End If
          sw.WriteLine(" " & (USIL - DSIL).ToString("F4", numFormat))
          sw.WriteLine(" 0")
@@ -811,9 +804,9 @@ divBreak1:
          sw.WriteLine(" " & USIL.ToString("F4", numFormat))
          sw.WriteLine(" 0")
          sw.WriteLine(" 0")
-         sw.WriteLine(" " & (pipexx.InnerHeight * 1000).ToString(numFormat))
+         sw.WriteLine(" " & (pipe.InnerHeight * 1000).ToString(numFormat))
          Try
-            sw.WriteLine(" " & CType(StartStr, IAeccStructure).RimElevation.ToString("F4", numFormat))
+            sw.WriteLine(" " & StartStr.RimElevation.ToString("F4", numFormat))
             Catch
             sw.WriteLine(" 0")
             End Try
@@ -821,28 +814,24 @@ divBreak1:
          sw.WriteLine(" 0")
          sw.WriteLine(" " & DSIL.ToString("F4", numFormat))
          Try
-            sw.WriteLine(" " & CType(EndtStr, IAeccStructure).RimElevation.ToString("F4", numFormat))
+            sw.WriteLine(" " & EndStr.RimElevation.ToString("F4", numFormat))
             Catch
             sw.WriteLine(" 0")
             End Try
          Try
             If bReverse Then
-               Dim sLength = CType(EndtStr, IAeccStructure).Name.Length
-               sw.WriteLine(CType(EndtStr, IAeccStructure).Name.Substring(0, sLength))
+               sw.WriteLine(EndStr.Name)
             Else
-               Dim sLength = CType(StartStr, IAeccStructure).Name.Length
-               sw.WriteLine(CType(StartStr, IAeccStructure).Name.Substring(0, sLength))
+               sw.WriteLine(StartStr.Name)
             End If
          Catch
             sw.WriteLine(" 0")
          End Try
          Try
             If bReverse = True Then
-               Dim sLength = CType(StartStr, IAeccStructure).Name.Length
-               sw.WriteLine(CType(StartStr, IAeccStructure).Name.Substring(0, sLength))
+               sw.WriteLine(StartStr.Name)
             Else
-               Dim sLength = CType(EndtStr, IAeccStructure).Name.Length
-               sw.WriteLine(CType(EndtStr, IAeccStructure).Name.Substring(0, sLength))
+               sw.WriteLine(EndStr.Name)
             End If
          Catch
             sw.WriteLine(" 0")
@@ -851,17 +840,17 @@ divBreak1:
          sw.WriteLine(" 0")
          Try
             If bReverse Then
-               If CType(EndtStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  sw.WriteLine(" " & (CType(EndtStr, IAeccStructure).StructureInnerLength * 1000).ToString(numFormat))
+               If EndStr.BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
+                  sw.WriteLine(" " & (EndStr.StructureInnerLength * 1000).ToString(numFormat))
                Else
-                  sw.WriteLine(" " & (CType(EndtStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
+                  sw.WriteLine(" " & (EndStr.StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
                End If
 
             Else
-               If CType(StartStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  sw.WriteLine(" " & (CType(StartStr, IAeccStructure).StructureInnerLength * 1000).ToString(numFormat))
+               If StartStr.BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
+                  sw.WriteLine(" " & (StartStr.StructureInnerLength * 1000).ToString(numFormat))
                Else
-                  sw.WriteLine(" " & (CType(StartStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
+                  sw.WriteLine(" " & (StartStr.StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
                End If
             End If
 
@@ -870,16 +859,16 @@ divBreak1:
          End Try
          Try
             If bReverse Then
-               If CType(StartStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  sw.WriteLine(" " & (CType(StartStr, IAeccStructure).StructureInnerLength * 1000).ToString(numFormat))
+               If StartStr.BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
+                  sw.WriteLine(" " & (StartStr.StructureInnerLength * 1000).ToString(numFormat))
                Else
-                  sw.WriteLine(" " & (CType(StartStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
+                  sw.WriteLine(" " & (StartStr.StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
                End If
             Else
-               If CType(EndtStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  sw.WriteLine(" " & (CType(EndtStr, IAeccStructure).StructureInnerLength * 1000).ToString(numFormat))
+               If EndStr.BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
+                  sw.WriteLine(" " & (EndStr.StructureInnerLength * 1000).ToString(numFormat))
                Else
-                  sw.WriteLine(" " & (CType(EndtStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
+                  sw.WriteLine(" " & (EndStr.StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
                End If
             End If
 
@@ -888,14 +877,14 @@ divBreak1:
          End Try
          Try
             If bReverse Then
-               If CType(EndtStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  sw.WriteLine(" " & (CType(EndtStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
+               If EndStr.BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
+                  sw.WriteLine(" " & (EndStr.StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
                Else
                   sw.WriteLine(" 0")
                End If
             Else
-               If CType(StartStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  sw.WriteLine(" " & (CType(StartStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
+               If StartStr.BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
+                  sw.WriteLine(" " & (StartStr.StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
                Else
                   sw.WriteLine(" 0")
                End If
@@ -905,14 +894,14 @@ divBreak1:
          End Try
          Try
             If bReverse Then
-               If CType(StartStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  sw.WriteLine(" " & (CType(StartStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
+               If StartStr.BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
+                  sw.WriteLine(" " & (StartStr.StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
                Else
                   sw.WriteLine(" 0")
                End If
             Else
-               If CType(EndtStr, IAeccStructure).BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
-                  sw.WriteLine(" " & (CType(EndtStr, IAeccStructure).StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
+               If EndStr.BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then
+                  sw.WriteLine(" " & (EndStr.StructureInnerDiameterOrWidth * 1000).ToString(numFormat))
                Else
                   sw.WriteLine(" 0")
                End If
@@ -928,24 +917,24 @@ divBreak1:
          sw.WriteLine(" 0")
          sw.WriteLine(" 3000")
          If bReverse Then
-            sw.WriteLine(" " & CType(pipexx.EndPoint, IAeccPoint3d).X.ToString("F4", numFormat))
+            sw.WriteLine(" " & pipe.EndPoint.X.ToString("F4", numFormat))
          Else
-            sw.WriteLine(" " & CType(pipexx.StartPoint, IAeccPoint3d).X.ToString("F4", numFormat))
+            sw.WriteLine(" " & pipe.StartPoint.X.ToString("F4", numFormat))
          End If
          If bReverse Then
-            sw.WriteLine(" " & CType(pipexx.EndPoint, IAeccPoint3d).Y.ToString("F4", numFormat))
+            sw.WriteLine(" " & pipe.EndPoint.Y.ToString("F4", numFormat))
          Else
-            sw.WriteLine(" " & CType(pipexx.StartPoint, IAeccPoint3d).Y.ToString("F4", numFormat))
+            sw.WriteLine(" " & pipe.StartPoint.Y.ToString("F4", numFormat))
          End If
          If bReverse Then
-            sw.WriteLine(" " & CType(pipexx.StartPoint, IAeccPoint3d).X.ToString("F4", numFormat))
+            sw.WriteLine(" " & pipe.StartPoint.X.ToString("F4", numFormat))
          Else
-            sw.WriteLine(" " & CType(pipexx.EndPoint, IAeccPoint3d).X.ToString("F4", numFormat))
+            sw.WriteLine(" " & pipe.EndPoint.X.ToString("F4", numFormat))
          End If
          If bReverse Then
-            sw.WriteLine(" " & CType(pipexx.StartPoint, IAeccPoint3d).Y.ToString("F4", numFormat))
+            sw.WriteLine(" " & pipe.StartPoint.Y.ToString("F4", numFormat))
          Else
-            sw.WriteLine(" " & CType(pipexx.EndPoint, IAeccPoint3d).Y.ToString("F4", numFormat))
+            sw.WriteLine(" " & pipe.EndPoint.Y.ToString("F4", numFormat))
          End If
          sw.WriteLine(" 1")
          sw.WriteLine(" 0")
