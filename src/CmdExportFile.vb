@@ -132,8 +132,8 @@ Public Class CmdExportFile
       Dim BrCount As Integer = UBound(BrchArr)
       Dim pathLength As Double
       For I = 0 To BrCount
-      Dim c2 As IAeccPipeNetworkPart()
-      c2 = Nothing
+      Dim pathParts As IAeccPipeNetworkPart()
+      pathParts = Nothing
       BrchArr(I) = Replace(BrchArr(I), DSprefix, "")
       Dim PName1, PName2 As String
       Try
@@ -169,11 +169,11 @@ Public Class CmdExportFile
          Else
             Dim startPipe = myPipes.Item(PName1)
             Dim endPipe = myPipes.Item(PName2)
-         myNet.FindShortestNetworkPath(CType(startPipe, IAeccPipeNetworkPart), CType(endPipe, IAeccPipeNetworkPart), c2, pathLength)
+         myNet.FindShortestNetworkPath(CType(startPipe, IAeccPipeNetworkPart), CType(endPipe, IAeccPipeNetworkPart), pathParts, pathLength)
 
          MDBranches.Add(New MDBranch(CInt(BrchArr(I)), (CInt(BrchMax(I)) - CInt(BrchMin(I)) + 1)))
-         Dim struText, struTwo As AeccStructure
-         struText = c2(1)
+         Dim struFirst, struOnPath As AeccStructure
+         struFirst = pathParts(1)
 
          Dim st As AeccStructure = Nothing
          Dim edStr As AeccStructure = Nothing
@@ -190,21 +190,21 @@ Public Class CmdExportFile
          If edStr Is Nothing Then
             MDBranches.Last()._Structures.Add(Nothing)
          Else
-            If edStr.Handle.Equals(struText.Handle) Then
+            If edStr.Handle.Equals(struFirst.Handle) Then
                MDBranches.Last()._Structures.Add(st)
             Else
                MDBranches.Last()._Structures.Add(edStr)
             End If
          End If
             MDBranches.Last()._SubBranchesEndingAtThisStructure.Add(Nothing)
-            For structIndex = 1 To c2.Length - 1 Step 2
-            struTwo = c2(structIndex)
-            MDBranches.Last()._Structures.Add(struTwo)
+            For structIndex = 1 To pathParts.Length - 1 Step 2
+            struOnPath = pathParts(structIndex)
+            MDBranches.Last()._Structures.Add(struOnPath)
             MDBranches.Last()._SubBranchesEndingAtThisStructure.Add(Nothing)
          Next
             Dim st3 As AeccStructure = Nothing
             Dim ed3 As AeccStructure = Nothing
-         Dim struLast As AeccStructure = c2(c2.Length - 1)
+         Dim struLast As AeccStructure = pathParts(pathParts.Length - 1)
          Try
             st3 = endPipe.StartStructure
          Catch
@@ -267,14 +267,14 @@ Public Class CmdExportFile
                   End If
                   'Set parent branch
                   Obr._ParentBranch = iBr + 1
-                  GoTo divBreak1
+                  GoTo NextBranch
                End If
                End If
             Next
          Next
       End If
       End If
-divBreak1:
+NextBranch:
       Next
       For Each vbr As MDBranch In MDBranches
          If vbr.IsUltimateParentBranchMainOne(MDBranches) Then
@@ -303,10 +303,10 @@ divBreak1:
             If vbr._BranchNumber <> 1 Then SBuilder1.Append(vbCrLf)
             SBuilder1.Append(vbCrLf & MDMessages.GetMsg(2032) & " " & vbr._BranchNumber)
             Dim brIndex As Integer = 0
-            Dim Int1 As Integer = 0
+            Dim iPipe As Integer = 0
             For brIndex = 0 To UBound(BrchArr)
                If CInt(BrchArr(brIndex)) = vbr._BranchNumber Then
-                  Int1 = CInt(BrchMin(brIndex))
+                  iPipe = CInt(BrchMin(brIndex))
                   Exit For
                End If
             Next
@@ -320,11 +320,11 @@ divBreak1:
                End Try
 
                SBuilder1.Append(vbCrLf & " " & MDMessages.GetMsg(2019) & " " & strStart)
-               Dim strPipe As String = DSprefix & MDBranch.PipeName(vbr._BranchNumber, Int1, nfiDefault)
+               Dim strPipe As String = DSprefix & MDBranch.PipeName(vbr._BranchNumber, iPipe, nfiDefault)
                PipesList.Remove(strPipe)
                SBuilder1.Append(vbCrLf & "  " & MDMessages.GetMsg(2033) & " " & strPipe)
 
-               Int1 = Int1 + 1
+               iPipe = iPipe + 1
             Next
             Dim strEnd As String = MDMessages.GetMsg(2018)
             Try
@@ -346,19 +346,19 @@ divBreak1:
       Next
       Dim fileTitle As String = Path.GetFileNameWithoutExtension(fileName)
       Dim frmFW As New FormExportFile(myNet.Name, SBuilder1.ToString, vbCrLf & SBuilder2.ToString & vbCrLf & vbCrLf & SBuilder3.ToString, fileTitle)
-      Dim exportFilText As String = ""
+      Dim exportFileExt As String = ""
       Dim dlgResult As DialogResult = Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(frmFW)
       If dlgResult <> DialogResult.OK Then Exit Sub
-      exportFilText = frmFW.TxtFileName.Text.Substring(frmFW.TxtFileName.Text.Length - 4)
+      exportFileExt = frmFW.TxtFileName.Text.Substring(frmFW.TxtFileName.Text.Length - 4)
 
-      If String.Compare(exportFilText, ".mdx", True) = 0 Then
+      If String.Compare(exportFileExt, ".mdx", True) = 0 Then
          Dim ind As Integer = 0
          Try
-            Dim xmlwritterSet As New XmlWriterSettings
-            xmlwritterSet.OmitXmlDeclaration = True
-            xmlwritterSet.Encoding = Encoding.UTF8
-            xmlwritterSet.Indent = True
-            Using writer As XmlWriter = XmlWriter.Create(frmFW.TxtFileName.Text, xmlwritterSet)
+            Dim xmlSettings As New XmlWriterSettings
+            xmlSettings.OmitXmlDeclaration = True
+            xmlSettings.Encoding = Encoding.UTF8
+            xmlSettings.Indent = True
+            Using writer As XmlWriter = XmlWriter.Create(frmFW.TxtFileName.Text, xmlSettings)
 
             writer.WriteStartElement("MicroDrainage")
             writer.WriteStartElement("Author")
@@ -422,12 +422,12 @@ divBreak1:
       ByRef BrchMin() As String, _
       ByRef index As Integer)
       Dim Bs As Integer = 0
-      Dim Int1 As Integer = 0
+      Dim iPipe As Integer = 0
       Dim jpipe As Integer
       Dim vbr As MDBranch = MDBranches((iBranch - 1))
       For Bs = 0 To UBound(BrchArr)
          If vbr._BranchNumber = CInt(BrchArr(Bs)) Then
-            Int1 = CInt(BrchMin(Bs))
+            iPipe = CInt(BrchMin(Bs))
             Exit For
          End If
       Next
@@ -453,7 +453,7 @@ divBreak1:
             Next
          End If
       End If
-         Int1 += 1
+         iPipe += 1
       Next
    End Sub
    Private Shared Sub SetDSIndices(ByRef MDBranches As List(Of MDBranch))
@@ -488,12 +488,12 @@ divBreak1:
       ByRef numFormat As System.Globalization.NumberFormatInfo, ByRef BrchArr() As String, ByRef BrchMin() As String)
 
       Dim Bs As Integer = 0
-      Dim Int1 As Integer = 0
+      Dim iPipe As Integer = 0
       Dim pipeNumber As String
       Dim vbr As MDBranch = MDBranches((iBranch - 1))
       For Bs = 0 To UBound(BrchArr)
          If vbr._BranchNumber = CInt(BrchArr(Bs)) Then
-            Int1 = CInt(BrchMin(Bs))
+            iPipe = CInt(BrchMin(Bs))
             Exit For
          End If
       Next
@@ -508,7 +508,7 @@ divBreak1:
 
             Next
          End If
-         pipeNumber = MDBranch.PipeName(vbr._BranchNumber, Int1, numFormat)
+         pipeNumber = MDBranch.PipeName(vbr._BranchNumber, iPipe, numFormat)
          Dim pipe As AeccPipe = Nothing
          Try
       pipe = network.Pipes.Item(pipePrefix & pipeNumber)
@@ -693,7 +693,7 @@ divBreak1:
                Next
             End If
          End If
-         Int1 = Int1 + 1
+         iPipe = iPipe + 1
       Next
       End Sub
 
@@ -736,12 +736,12 @@ divBreak1:
       ByRef numFormat As System.Globalization.NumberFormatInfo, ByRef BrchArr() As String, ByRef BrchMin() As String)
 
       Dim Bs As Integer = 0
-      Dim Int1 As Integer = 0
+      Dim iPipe As Integer = 0
       Dim pipeNumber As String
       Dim vbr As MDBranch = MDBranches((iBranch - 1))
       For Bs = 0 To UBound(BrchArr)
          If vbr._BranchNumber = CInt(BrchArr(Bs)) Then
-            Int1 = CInt(BrchMin(Bs))
+            iPipe = CInt(BrchMin(Bs))
             Exit For
          End If
       Next
@@ -756,7 +756,7 @@ divBreak1:
 
             Next
          End If
-         pipeNumber = MDBranch.PipeName(vbr._BranchNumber, Int1, numFormat)
+         pipeNumber = MDBranch.PipeName(vbr._BranchNumber, iPipe, numFormat)
          Dim pipe = network.Pipes.Item(pipePrefix & pipeNumber)
          Dim StartStr As AeccStructure = Nothing
          Try
@@ -992,7 +992,7 @@ divBreak1:
                Next
             End If
          End If
-         Int1 = Int1 + 1
+         iPipe = iPipe + 1
       Next
    End Sub
       Public Function GetDouble(ByVal doublestring As String) As Double
