@@ -15,9 +15,9 @@ Public Class FormSelectNetwork
     ''' An empty string means nothing was chosen. The caller gets the network name here and the
     ''' structure handles in the next two fields.
     ''' </summary>
-    Public m_sSelItem As String = New String("")
-    Public m_sStruct As String = New String("")
-    Public m_eStruct As String = New String("")
+    Public m_sSelItem As String = ""
+    Public m_sStruct As String = ""
+    Public m_eStruct As String = ""
     Public m_isRename As Boolean = True
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
@@ -60,7 +60,7 @@ Public Class FormSelectNetwork
         Dim pipeNetIt As AeccPipeNetworks = pipeDB.PipeNetworks
         ' The height spanned by both pick rows, e.g. 110 + 13 - 79 = 44. The form shrinks by this
         ' much when those rows are hidden.
-        Dim nOfs As Object = Label3.Location.Y + Label3.Size.Height - Label2.Location.Y
+        Dim nOfs As Integer = Label3.Location.Y + Label3.Size.Height - Label2.Location.Y
         Label2.ForeColor = Color.Red
         Label3.ForeColor = Color.Red
         If Not m_isRename Then
@@ -83,7 +83,7 @@ Public Class FormSelectNetwork
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         Dim networkName As String = ""
-        Dim index As Object = -1
+        Dim index As Integer = -1
         Dim msg As String = MDMessages.GetMsg(2015)
         If GetNetworkFromDrawing(msg, networkName) Then
             index = ComboNetworkList.FindStringExact(networkName)
@@ -126,10 +126,10 @@ Public Class FormSelectNetwork
         End If
     End Sub
 
-    Private Function GetNetworkFromDrawing(ByRef promt As String, ByRef networkName As String) As Boolean
+    Private Function GetNetworkFromDrawing(ByRef prompt As String, ByRef networkName As String) As Boolean
         Dim ed As Editor = Application.DocumentManager.MdiActiveDocument.Editor
         GetNetworkFromDrawing = False
-        Dim opts As New PromptEntityOptions(vbLf & promt)
+        Dim opts As New PromptEntityOptions(vbLf & prompt)
         opts.SetRejectMessage(MDMessages.GetMsg(2016))
         opts.AddAllowedClass(GetType([Structure]), True)
         opts.AddAllowedClass(GetType(Pipe), True)
@@ -159,13 +159,12 @@ Public Class FormSelectNetwork
         End If
     End Function
 
-    Private Function GetStructClosestTo(ByRef promt As Point3d, ByRef strHandle As String) As Boolean
+    Private Function GetStructClosestTo(ByRef userPoint As Point3d, ByRef strHandle As String) As Boolean
         Dim pipeDB As Object = New AeccPipeDatabase()
         pipeDB.Init(HostApplicationServices.WorkingDatabase.AcadDatabase)
-        Dim pntUser As Point3d = promt
         Dim minDist As Double = Double.MaxValue
         Dim index As Integer = 0
-        Dim struthndl As String = ""
+        Dim struHandle As String = ""
 
         GetStructClosestTo = False
         ' With no network selected (an empty list), no network matches and no structure is found.
@@ -173,7 +172,7 @@ Public Class FormSelectNetwork
         Dim pipeNetwork As AeccPipeNetwork = Nothing
         Dim pipeNetIt As AeccPipeNetworks = pipeDB.PipeNetworks
         Dim structures As AeccStructures = Nothing
-        Dim struth As AeccStructure = Nothing
+        Dim stru As AeccStructure = Nothing
         For Each pipeNetwork In pipeNetIt
             If pipeNetwork.Name = sNetwork Then
                 structures = pipeNetwork.Structures
@@ -181,15 +180,15 @@ Public Class FormSelectNetwork
                 ' Runs one past the last element. ElementAtOrDefault returns Nothing there, and
                 ' the null check skips it.
                 For index = 0 To count
-                    struth = structures.Cast(Of Object).ElementAtOrDefault(index)
-                    If struth IsNot Nothing Then
+                    stru = structures.Cast(Of Object).ElementAtOrDefault(index)
+                    If stru IsNot Nothing Then
                         ' Structure elevation is dropped by setting Z to 0.
-                        Dim pntSt As New Point3d(struth.Position.X, struth.Position.Y, 0)
+                        Dim pntSt As New Point3d(stru.Position.X, stru.Position.Y, 0)
                         ' Strict less-than means that on equal distances the first structure found
                         ' wins.
-                        If pntSt.DistanceTo(pntUser) < minDist Then
-                            minDist = pntSt.DistanceTo(pntUser)
-                            struthndl = struth.Handle
+                        If pntSt.DistanceTo(userPoint) < minDist Then
+                            minDist = pntSt.DistanceTo(userPoint)
+                            struHandle = stru.Handle
                             GetStructClosestTo = True
                         End If
                     End If
@@ -198,7 +197,7 @@ Public Class FormSelectNetwork
             End If
         Next
         ' strHandle is left unchanged when the network is missing or has no structures.
-        If GetStructClosestTo Then strHandle = struthndl
+        If GetStructClosestTo Then strHandle = struHandle
     End Function
 
     ''' <summary>
