@@ -169,7 +169,7 @@ Public Class CmdExportFile
          Else
             Dim startPipe = myPipes.Item(PName1)
             Dim endPipe = myPipes.Item(PName2)
-         myNet.FindShortestNetworkPath(CType(startPipe, IAeccPipeNetworkPart), CType(endPipe, IAeccPipeNetworkPart), pathParts, pathLength)
+         myNet.FindShortestNetworkPath(startPipe, endPipe, pathParts, pathLength)
 
          MDBranches.Add(New MDBranch(CInt(BrchArr(I)), (CInt(BrchMax(I)) - CInt(BrchMin(I)) + 1)))
          Dim struFirst, struOnPath As AeccStructure
@@ -231,9 +231,8 @@ Public Class CmdExportFile
       End Try
       Next
       'end branches
-      Dim arrayTemp(MDBranches.Count - 1) As MDBranch
+      Dim arrayTemp As MDBranch() = MDBranches.ToArray
       Dim x As Integer
-      arrayTemp = MDBranches.ToArray
       insertion_sort(arrayTemp, MDBranches.Count - 1)
       MDBranches.Clear()
       For x = 0 To UBound(arrayTemp)

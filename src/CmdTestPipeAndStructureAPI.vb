@@ -144,9 +144,7 @@ Public Class CmdTestPipeAndStructureAPI
             arrIn(1) = aPipe.StartPoint.Y
             arrIn(2) = aPipe.StartPoint.Z
 
-            Dim pointArray As Object = arrIn
-            Dim projected As Object
-            projected = aPipe.Project2dPointVertically(pointArray)
+            aPipe.Project2dPointVertically(arrIn)
             ' Only success or the exception message is added to the report.
             msg1 &= "OK"
         Catch ex As System.Exception
