@@ -13,13 +13,13 @@ Imports System.Windows.Forms
 
 Public Class CmdExportFile
    <CommandMethod("MDLink", "MDExportFile", CommandFlags.Session)> Public Sub ExportFile()
-      Dim PipeNetApp As Object = New AeccPipeDatabaseClass()
-      PipeNetApp.Init(HostApplicationServices.WorkingDatabase.AcadDatabase)
+      Dim pipeDB As Object = New AeccPipeDatabaseClass()
+      pipeDB.Init(HostApplicationServices.WorkingDatabase.AcadDatabase)
       Dim fileName = System.IO.Path.GetFileName(HostApplicationServices.WorkingDatabase.Filename)
       Dim db As Database = HostApplicationServices.WorkingDatabase
       Dim ed As Editor = Core.Application.DocumentManager.MdiActiveDocument.Editor
       Dim myNet As AeccPipeNetwork = Nothing
-      Dim myNets As AeccPipeNetworks = PipeNetApp.PipeNetworks
+      Dim myNets As AeccPipeNetworks = pipeDB.PipeNetworks
       Dim frm As New FormSelectNetwork
       frm.m_isRename = False
       Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(frm)

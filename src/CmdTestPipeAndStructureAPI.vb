@@ -35,10 +35,10 @@ Public Class CmdTestPipeAndStructureAPI
         End Try
 
         'Serve only one document for now in the case of multiple drawings open
-        Dim aDoc1 As Autodesk.AutoCAD.ApplicationServices.Document = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument()
+        Dim acDoc As Autodesk.AutoCAD.ApplicationServices.Document = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument()
         ' The prompt runs in the AutoCAD active document, while objects are resolved through the
         ' COM pipe document obtained above.
-        Dim ed As Editor = aDoc1.Editor
+        Dim ed As Editor = acDoc.Editor
 
         Dim aPipe As AeccPipe = Nothing
         Dim done As Boolean = False
