@@ -126,14 +126,4 @@ Namespace Autodesk.AutoCAD.Geometry
         End Function
     End Structure
 
-    Public Structure Point2d
-        Public ReadOnly Property X As Double
-        Public ReadOnly Property Y As Double
-
-        Public Sub New(x As Double, y As Double)
-            Me.X = x
-            Me.Y = y
-        End Sub
-    End Structure
-
 End Namespace

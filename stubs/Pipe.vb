@@ -53,19 +53,6 @@ Namespace Autodesk.AECC.Interop.Pipe
         ReadOnly Property Handle As String
     End Interface
 
-    Public Interface IAeccPipe
-        Inherits IAeccPipeNetworkPart
-    End Interface
-
-    Public Interface IAeccStructure
-        Inherits IAeccPipeNetworkPart
-        ReadOnly Property Position As IAeccPoint3d
-        ReadOnly Property RimElevation As Double
-        ReadOnly Property BoundingShape As AeccStructureBoundingShape
-        ReadOnly Property StructureInnerLength As Double
-        ReadOnly Property StructureInnerDiameterOrWidth As Double
-    End Interface
-
     Public Interface IAeccParam
         ReadOnly Property Key As String
         ReadOnly Property DisplayName As String
@@ -354,7 +341,6 @@ Namespace Autodesk.AECC.Interop.Pipe
 
     Public Class AeccPipe
         Inherits AeccNetworkPart
-        Implements IAeccPipe
 
         Friend Sub New(element As XElement, network As AeccPipeNetwork)
             MyBase.New(element, network)
@@ -531,20 +517,19 @@ Namespace Autodesk.AECC.Interop.Pipe
 
     Public Class AeccStructure
         Inherits AeccNetworkPart
-        Implements IAeccStructure
 
         Friend Sub New(element As XElement, network As AeccPipeNetwork)
             MyBase.New(element, network)
         End Sub
 
         ''' <summary>X and Y from the drawing, at the rim's elevation.</summary>
-        Public ReadOnly Property Position As IAeccPoint3d Implements IAeccStructure.Position
+        Public ReadOnly Property Position As IAeccPoint3d
             Get
                 Return New Point(Number("X"), Number("Y"), RimElevation)
             End Get
         End Property
 
-        Public ReadOnly Property RimElevation As Double Implements IAeccStructure.RimElevation
+        Public ReadOnly Property RimElevation As Double
             Get
                 Return Number("Rim")
             End Get
@@ -569,20 +554,20 @@ Namespace Autodesk.AECC.Interop.Pipe
             End Get
         End Property
 
-        Public ReadOnly Property BoundingShape As AeccStructureBoundingShape Implements IAeccStructure.BoundingShape
+        Public ReadOnly Property BoundingShape As AeccStructureBoundingShape
             Get
                 Return Choice(Of AeccStructureBoundingShape)("Shape", "aeccStructureBoundingShape")
             End Get
         End Property
 
-        Public ReadOnly Property StructureInnerDiameterOrWidth As Double Implements IAeccStructure.StructureInnerDiameterOrWidth
+        Public ReadOnly Property StructureInnerDiameterOrWidth As Double
             Get
                 Return Number("Diameter")
             End Get
         End Property
 
         ''' <summary>A box's Length from the drawing; a cylinder's diameter.</summary>
-        Public ReadOnly Property StructureInnerLength As Double Implements IAeccStructure.StructureInnerLength
+        Public ReadOnly Property StructureInnerLength As Double
             Get
                 If BoundingShape = AeccStructureBoundingShape.aeccStructureBoundingShapeBox Then Return Number("Length")
                 Return StructureInnerDiameterOrWidth
